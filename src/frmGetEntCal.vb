@@ -185,7 +185,7 @@ Friend Class frmGetEntCal
 					Exit Sub
 				End If
 				
-				Info.Text = sapText(HelpContextID + 6, cobYear)
+				Info.Text = sapText(HelpContextID + 6, cobYear.Text)
 				Info.Refresh()
 				
 				ProgressBar1.Minimum = 0
@@ -208,7 +208,6 @@ Friend Class frmGetEntCal
 				Cursor = cursor_Renamed
 			End Try
 			
-			mbStart = False
 			
 		Catch ex As Exception
 			sapError(ex, CLASS_NAME, "cmbStart_Click", Nothing, False, Nothing, False)
@@ -313,9 +312,9 @@ Friend Class frmGetEntCal
 			mcolCItems = New CalBase.CItems
 			For Each objItem In colItems
 				If objItem.Subject = holidayText Then
-					If mbFreedays Then mcolCItems.AddExistingItem(objItem)
-				Else
 					If mbHolidays Then mcolCItems.AddExistingItem(objItem)
+				Else
+					If mbFreedays Then mcolCItems.AddExistingItem(objItem)
 				End If
 			Next 
 			colItems = Nothing
@@ -484,7 +483,7 @@ PROC_EXIT:
 				mlSec = CInt(Math.Round((mlSec + (nState - mlTStart) / (mlRCount - mlDone) * (ProgressBar1.Maximum - mlRCount)) / 2, 0))
 			End If
 			If Not mbDelete Then
-				Info.Text = sapText(HelpContextID + 6, cobYear)
+				Info.Text = sapText(HelpContextID + 6, cobYear.Text)
 			Else
 				Info.Text = sapText(HelpContextID + TXT_DELETING)
 			End If
@@ -544,6 +543,7 @@ PROC_KILL:
 		' The form always closes here.
 		mcolCItems = Nothing
 		mcolCreatetApps = Nothing
+		mbStart = False
 		PictureBox1.Visible = False
 		
 		cmbAbbruch.Enabled = True

@@ -5,7 +5,6 @@ Partial Class frmSAPSyncInter
 		MyBase.New()
 		'This call is required by the Windows Form Designer.
 		InitializeComponent()
-		InitializeForm()
 	End Sub
 	'Form overrides dispose to clean up the component list.
 	<System.Diagnostics.DebuggerNonUserCode()> Protected Overloads Overrides Sub Dispose(ByVal Disposing As Boolean)

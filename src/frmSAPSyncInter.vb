@@ -52,7 +52,7 @@ Friend Class frmSAPSyncInter
 		End Set
 	End Property
 	
-	Private Sub InitializeForm()
+	Private Sub InitializeForm() Handles Me.Load
 		' 4100 + 10 = 4110, so the summary texts are 4111 to 4114.
 		mintFormTextOffset = HelpContextID + 10
 		If mbShowHelpOnly Then
