@@ -226,19 +226,26 @@ Namespace Global.CalSync
 			For Each objChange As Change In colChanges
 				Dim colItems As New CalBase.CItems
 				Dim objResults As CalConnector.IConnectorResults = Nothing
+				Dim bWritten As Boolean = False
 				colItems.AddExistingItem(objChange.Item)
-				If bStop OrElse objConnector Is Nothing Then
-					If Not objChange.OldLine Is Nothing Then colHistory.Add(objChange.OldLine)
-				ElseIf objConnector.Update(colItems, objResults) = CalConnector.ICalEnums.connectorStatus.connStatError Then
-					For Each strText As String In objResults.Texts
-						AddError(strText)
-					Next
-					If Not objChange.OldLine Is Nothing Then colHistory.Add(objChange.OldLine)
+				If Not bStop AndAlso Not objConnector Is Nothing Then
+					bWritten = objConnector.Update(colItems, objResults) = CalConnector.ICalEnums.connectorStatus.connStatOK
+					If Not bWritten Then
+						For Each strText As String In objResults.Texts
+							AddError(strText)
+						Next
+					End If
 					bStop = Visual("OneUpdateDone", objChange.Item)
-				Else
-					If bToSlave And Not objChange.Partner Is Nothing Then colHistory.Add(objChange.Partner.Key & vbTab & objChange.Item.Key & vbTab & CalBase.utils.ItemText(objChange.Item))
-					If Not bToSlave And Not objChange.Partner Is Nothing Then colHistory.Add(objChange.Item.Key & vbTab & objChange.Partner.Key & vbTab & CalBase.utils.ItemText(objChange.Item))
-					bStop = Visual("OneUpdateDone", objChange.Item)
+				End If
+				If Not bWritten Then
+					If Not objChange.OldLine Is Nothing Then colHistory.Add(objChange.OldLine)
+				ElseIf Not objChange.Partner Is Nothing Then
+					' A delete has no partner and leaves no line.
+					If bToSlave Then
+						colHistory.Add(objChange.Partner.Key & vbTab & objChange.Item.Key & vbTab & CalBase.utils.ItemText(objChange.Item))
+					Else
+						colHistory.Add(objChange.Item.Key & vbTab & objChange.Partner.Key & vbTab & CalBase.utils.ItemText(objChange.Item))
+					End If
 				End If
 			Next
 		End Sub
