@@ -211,6 +211,12 @@ Friend Class frmGetEntCal
 			
 		Catch ex As Exception
 			sapError(ex, CLASS_NAME, "cmbStart_Click", Nothing, False, Nothing, False)
+			' The controls are re-enabled so that the year can be changed or the dialog closed.
+			mbStart = False
+			PictureBox1.Visible = False
+			prop(True)
+			Check1.Enabled = True
+			Check2.Enabled = True
 		Finally
 			utils.Log("leaving", CLASS_NAME, "cmbStart_Click")
 		End Try
@@ -459,7 +465,7 @@ PROC_EXIT:
 		
 		
 		If mobjSlaveConnector.Update(colDeleteItems, oResults) = CalConnector.ICalEnums.connectorStatus.connStatError Then
-			
+			Call DisplayBugs(oResults.Texts)
 		Else
 			If mbDelete = False Then
 				' Only items whose Update did not return connStatError are recorded, so a later

@@ -237,6 +237,11 @@ error1:
 			' The timer is stopped before the sync starts so that a later tick cannot start a
 			' second run.
 			Timer_Renamed.Enabled = CBool(False)
+			' A Cancel clicked during the start delay closes the form before the sync starts.
+			If mbCancel = True Then
+				Me.Close()
+				Exit Sub
+			End If
 			' Both the form and the sync object start the run with a cleared cancel flag.
 			mbCancel = False
 			If Not objSync Is Nothing Then

@@ -138,6 +138,11 @@ Public Class SyncClTests
 		WriteIni("csyncBothWays")
 		WriteCalendar("r3.cal", "m1 2026-05-01 Meeting", "h1 2026-05-02 Holiday")
 		WriteCalendar("slave.cal", "s1 2026-05-03 Lunch")
+		Dim frmCancelled As New frmSAPSyncInter With {.StartImmediate = True, .StartDelay = 1}
+		frmCancelled.Show()
+		frmCancelled.cmbAbbruch.PerformClick()
+		RunUntilClosed(frmCancelled)
+		Assert.False(File.Exists("u.p.his"))
 		frm.StartImmediate = True
 		frm.Show()
 		RunUntilClosed(frm)
