@@ -38,7 +38,7 @@ Friend Class frmGetEntCal
 	Dim mbStart As Boolean
 	Dim mlTStart As Integer
 	Dim mlRCount As Integer
-	Dim mintMPdefault As System.Windows.Forms.Cursor
+	Dim mcurDefault As System.Windows.Forms.Cursor
 	Dim mbShowTime As Boolean
 	Dim mbDelete As Boolean
 	Dim mlDone As Integer
@@ -88,7 +88,7 @@ Friend Class frmGetEntCal
 		' Text ids are this offset plus a TXT_ constant. Example: 4130 + 13 = 4143 for "no
 		' holidays".
 		mintFormTextOffset = HelpContextID
-		mintMPdefault = Me.Cursor
+		mcurDefault = Me.Cursor
 		
 		cmbStart.Enabled = True
 		Check1.Enabled = True
@@ -143,7 +143,7 @@ Friend Class frmGetEntCal
 		
 		Dim dateEnd As Date
 		Dim dateStart As Date
-		Dim cursor_Renamed As System.Windows.Forms.Cursor
+		Dim oldCursor As System.Windows.Forms.Cursor
 		
 		Try
 			utils.Log("entering", CLASS_NAME, "cmbStart_Click")
@@ -165,7 +165,7 @@ Friend Class frmGetEntCal
 			
 			PictureBox1.Visible = True
 			
-			cursor_Renamed = Cursor
+			oldCursor = Cursor
 			Try
 				Cursor = System.Windows.Forms.Cursors.WaitCursor
 				dateStart = DateSerial(CInt(cobYear.Text), 1, 1)
@@ -175,7 +175,7 @@ Friend Class frmGetEntCal
 				
 				' On failure the controls are re-enabled and the dialog closes.
 				If loadR3data(dateStart, dateEnd) = False Then
-					Cursor = cursor_Renamed
+					Cursor = oldCursor
 					PictureBox1.Visible = False
 					prop(True)
 					Check1.Enabled = True
@@ -205,7 +205,7 @@ Friend Class frmGetEntCal
 				' can be clicked.
 				Timer1.Enabled = True
 			Finally
-				Cursor = cursor_Renamed
+				Cursor = oldCursor
 			End Try
 			
 			
@@ -538,7 +538,7 @@ PROC_KILL:
 						
 						mlTStart = CInt(DateAndTime.Timer)
 						Timer1.Enabled = True
-						Cursor = mintMPdefault
+						Cursor = mcurDefault
 						Exit Sub
 					End If
 				End If
@@ -556,7 +556,7 @@ PROC_KILL:
 		prop(True)
 		Check1.Enabled = True
 		Check2.Enabled = True
-		Cursor = mintMPdefault
+		Cursor = mcurDefault
 		ProgressBar1.Visible = False
 		
 		ProgressBar1.Value = 0

@@ -20,7 +20,7 @@ Partial Class frmSAPSyncInter
 	Public ToolTip1 As System.Windows.Forms.ToolTip
 	Public WithEvents cmbAbbruch As System.Windows.Forms.Button
 	Public WithEvents cmbStart As System.Windows.Forms.Button
-	Public WithEvents Timer_Renamed As System.Windows.Forms.Timer
+	Public WithEvents tmrStart As System.Windows.Forms.Timer
 	Public WithEvents ProgressBar1 As System.Windows.Forms.ProgressBar
 	Public WithEvents SyncInfo As System.Windows.Forms.Label
 	Public WithEvents Info As System.Windows.Forms.Label
@@ -33,7 +33,7 @@ Partial Class frmSAPSyncInter
 		Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
 		Me.cmbAbbruch = New System.Windows.Forms.Button()
 		Me.cmbStart = New System.Windows.Forms.Button()
-		Me.Timer_Renamed = New System.Windows.Forms.Timer(Me.components)
+		Me.tmrStart = New System.Windows.Forms.Timer(Me.components)
 		Me.ProgressBar1 = New System.Windows.Forms.ProgressBar()
 		Me.SyncInfo = New System.Windows.Forms.Label()
 		Me.Info = New System.Windows.Forms.Label()

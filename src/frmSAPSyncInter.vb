@@ -217,7 +217,7 @@ Friend Class frmSAPSyncInter
 		cmbAbbruch.Enabled = True
 		bRunning = True
 		PictureBox1.Visible = True
-		Timer_Renamed.Enabled = CBool(True)
+		tmrStart.Enabled = CBool(True)
 		ProgressBar1.Visible = True
 		ProgressBar1.Maximum = 100
 		ProgressBar1.Minimum = 0
@@ -229,14 +229,14 @@ error1:
 		Call CalBase.ErrorHandler.sapError(CLASS_NAME, "cmbStart_Click", Nothing, Nothing, False, Nothing, False)
 	End Sub
 	
-	Private Sub Timer_Renamed_Tick(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles Timer_Renamed.Tick
+	Private Sub tmrStart_Tick(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles tmrStart.Tick
 		
 		If mlngStartDelay > 0 Then
 			mlngStartDelay = mlngStartDelay - 1
 		Else
 			' The timer is stopped before the sync starts so that a later tick cannot start a
 			' second run.
-			Timer_Renamed.Enabled = CBool(False)
+			tmrStart.Enabled = CBool(False)
 			' A Cancel clicked during the start delay closes the form before the sync starts.
 			If mbCancel = True Then
 				Me.Close()
