@@ -432,10 +432,10 @@ PROC_EXIT:
 	''' </summary>
 	Sub nextRecord()
 		
-		Dim colDeleteItems As New CalBase.CItems
+		Dim colUpdateItems As New CalBase.CItems
 		Dim objDeleteItem As New CalBase.CItem
 		Dim oResults As CalConnector.IConnectorResults = Nothing
-		Dim nState As Integer
+		Dim nNow As Integer
 		
 		
 		' Lets a pending Cancel click set mbCancel before it is checked below.
@@ -454,23 +454,23 @@ PROC_EXIT:
 		If mbDelete = False Then
 			' The first item (index 1) is taken and removed on each tick, so the collection works
 			' as a queue. An empty queue ends the run.
-			colDeleteItems.AddExistingItem(mcolCItems(1))
+			colUpdateItems.AddExistingItem(mcolCItems(1))
 			mcolCItems.Remove(1)
 		Else
 			objDeleteItem = mcolCreatetApps(1)
 			objDeleteItem.SyncAction = CalBase.CItem.CItemActionsStatus.syncaDelete_to_master
-			colDeleteItems.AddExistingItem(objDeleteItem)
+			colUpdateItems.AddExistingItem(objDeleteItem)
 			mcolCreatetApps.Remove(1)
 		End If
 		
 		
-		If mobjSlaveConnector.Update(colDeleteItems, oResults) = CalConnector.ICalEnums.connectorStatus.connStatError Then
+		If mobjSlaveConnector.Update(colUpdateItems, oResults) = CalConnector.ICalEnums.connectorStatus.connStatError Then
 			Call DisplayBugs(oResults.Texts)
 		Else
 			If mbDelete = False Then
 				' Only items whose Update did not return connStatError are recorded, so a later
 				' delete touches only entries that were written.
-				mcolCreatetApps.AddExistingItem(colDeleteItems(1))
+				mcolCreatetApps.AddExistingItem(colUpdateItems(1))
 			End If
 		End If
 		
@@ -480,13 +480,13 @@ PROC_EXIT:
 		' a resume (mlDone = records before the pause) it waits until mlDone exceeds 10. Example:
 		' 20 s elapsed over 20 records, Maximum 100, gives 20 / 20 * 80 = 80 s left.
 		If mlRCount > 10 And ProgressBar1.Maximum > 10 And (mlDone = 0 Or mlDone > 10) Then
-			nState = CInt(Math.Round(DateAndTime.Timer, 0))
+			nNow = CInt(Math.Round(DateAndTime.Timer, 0))
 			If mlSec = 0 Then
-				mlSec = CInt(Math.Round((nState - mlTStart) / (mlRCount - mlDone) * (ProgressBar1.Maximum - mlRCount), 0))
+				mlSec = CInt(Math.Round((nNow - mlTStart) / (mlRCount - mlDone) * (ProgressBar1.Maximum - mlRCount), 0))
 			Else
 				' Later estimates are averaged with the previous one to smooth jumps. Example:
 				' previous 80 s, new raw value 60 s, gives 70 s.
-				mlSec = CInt(Math.Round((mlSec + (nState - mlTStart) / (mlRCount - mlDone) * (ProgressBar1.Maximum - mlRCount)) / 2, 0))
+				mlSec = CInt(Math.Round((mlSec + (nNow - mlTStart) / (mlRCount - mlDone) * (ProgressBar1.Maximum - mlRCount)) / 2, 0))
 			End If
 			If Not mbDelete Then
 				Info.Text = sapText(HelpContextID + 6, cobYear.Text)
@@ -495,7 +495,7 @@ PROC_EXIT:
 			End If
 			Info.Text = Info.Text & vbCr & sapText(HelpContextID + 7, CStr(mlSec))
 			Info.Refresh()
-			mlTlast = nState
+			mlTlast = nNow
 		End If
 		
 		ProgressBar1.Value = mlRCount
