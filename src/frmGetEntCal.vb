@@ -169,9 +169,7 @@ Friend Class frmGetEntCal
 			Try
 				Cursor = System.Windows.Forms.Cursors.WaitCursor
 				dateStart = DateSerial(CInt(cobYear.Text), 1, 1)
-				' The month argument evaluates to 12, so the range runs from 1 January to 31
-				' December of the selected year.
-				dateEnd = DateSerial(CInt(cobYear.Text), TXT_FREEDAY, 31)
+				dateEnd = DateSerial(CInt(cobYear.Text), 12, 31)
 				
 				' On failure the controls are re-enabled and the dialog closes.
 				If loadR3data(dateStart, dateEnd) = False Then
@@ -185,7 +183,7 @@ Friend Class frmGetEntCal
 					Exit Sub
 				End If
 				
-				Info.Text = sapText(HelpContextID + 6, cobYear.Text)
+				Info.Text = sapText(HelpContextID + TXT_GET_HDAYS, cobYear.Text)
 				Info.Refresh()
 				
 				ProgressBar1.Minimum = 0
@@ -239,7 +237,7 @@ Friend Class frmGetEntCal
 		
 		oSapCalendar = Nothing
 		loadR3data = False
-		Info.Text = sapText(HelpContextID + 4)
+		Info.Text = sapText(HelpContextID + TXT_R3_OPEN)
 		Info.Refresh()
 		
 		
@@ -250,7 +248,7 @@ Friend Class frmGetEntCal
 		
 		If mobjProp.load() = False Then
 			utils.Log("no properties found for User = " & mstrUser & " and Profile=" & mstrProfile, CLASS_NAME, "loadR3data")
-			MsgBox(sapText(HelpContextID + 16), MsgBoxStyle.Exclamation, Text)
+			MsgBox(sapText(HelpContextID + TXT_NOLOGONINFO), MsgBoxStyle.Exclamation, Text)
 			GoTo PROC_EXIT
 		End If
 		
@@ -382,7 +380,7 @@ Friend Class frmGetEntCal
 			utils.ConvertCItemsDate(mcolCItems, True)
 		End If
 		
-		Info.Text = sapText(HelpContextID + 5)
+		Info.Text = sapText(HelpContextID + TXT_AK_OPEN)
 		Info.Refresh()
 		
 		Select Case mobjProp.SlaveType
@@ -489,11 +487,11 @@ PROC_EXIT:
 				mlSec = CInt(Math.Round((mlSec + (nNow - mlTStart) / (mlRCount - mlDone) * (ProgressBar1.Maximum - mlRCount)) / 2, 0))
 			End If
 			If Not mbDelete Then
-				Info.Text = sapText(HelpContextID + 6, cobYear.Text)
+				Info.Text = sapText(HelpContextID + TXT_GET_HDAYS, cobYear.Text)
 			Else
 				Info.Text = sapText(HelpContextID + TXT_DELETING)
 			End If
-			Info.Text = Info.Text & vbCr & sapText(HelpContextID + 7, CStr(mlSec))
+			Info.Text = Info.Text & vbCr & sapText(HelpContextID + TXT_TIME_LEFT, CStr(mlSec))
 			Info.Refresh()
 			mlTlast = nNow
 		End If
