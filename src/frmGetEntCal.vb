@@ -411,8 +411,6 @@ Friend Class frmGetEntCal
 PROC_EXIT: 
 		loadR3data = bSuccess
 		
-		Exit Function
-		
 	End Function
 	
 	Private Sub Timer1_Tick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Timer1.Tick
@@ -431,7 +429,7 @@ PROC_EXIT:
 	Sub nextRecord()
 		
 		Dim colUpdateItems As New CalBase.CItems
-		Dim objDeleteItem As New CalBase.CItem
+		Dim objDeleteItem As CalBase.CItem
 		Dim oResults As CalConnector.IConnectorResults = Nothing
 		Dim nNow As Integer
 		

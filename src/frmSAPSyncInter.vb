@@ -28,7 +28,7 @@ Friend Class frmSAPSyncInter
 	Private mintFormTextOffset As Integer
 	Private bRunning As Boolean
 	
-	Private Shadows HelpContextID As Integer = 4100
+	Private HelpContextID As Integer = 4100
 	
 	Private WithEvents objSync As CalSync.Sync
 	
@@ -141,13 +141,11 @@ Friend Class frmSAPSyncInter
 			Case "syncreads"
 				' Each step raises the bar only if it is still below that step's value, so
 				' repeated events never move the bar backwards.
-				If ProgressBar1.Value > 40 Then
-				Else
+				If ProgressBar1.Value <= 40 Then
 					ProgressBar1.Value = 50
 				End If
 			Case "useractiondone"
-				If ProgressBar1.Value > 50 Then
-				Else
+				If ProgressBar1.Value <= 50 Then
 					ProgressBar1.Value = 60
 				End If
 				SyncInfo.Text = CalBase.ErrorHandler.sapText(HelpContextID + TXT_APPS_UPDATE)
@@ -162,22 +160,19 @@ Friend Class frmSAPSyncInter
 			Case "OneUpdateDone"
 				'NOP
 			Case "updates"
-				If ProgressBar1.Value > 60 Then
-				Else
+				If ProgressBar1.Value <= 60 Then
 					ProgressBar1.Value = 70
 				End If
 			Case "updatestartm"
 				'NOP
 			Case "updatem"
-				If ProgressBar1.Value > 70 Then
-				Else
+				If ProgressBar1.Value <= 70 Then
 					ProgressBar1.Value = 80
 				End If
 			Case "synckeysm"
 				'NOP
 			Case "synckeyss"
-				If ProgressBar1.Value > 80 Then
-				Else
+				If ProgressBar1.Value <= 80 Then
 					ProgressBar1.Value = 90
 				End If
 			Case "updatehis"
@@ -217,12 +212,11 @@ Friend Class frmSAPSyncInter
 		cmbAbbruch.Enabled = True
 		bRunning = True
 		PictureBox1.Visible = True
-		tmrStart.Enabled = CBool(True)
+		tmrStart.Enabled = True
 		ProgressBar1.Visible = True
 		ProgressBar1.Maximum = 100
 		ProgressBar1.Minimum = 0
 		ProgressBar1.Value = 0
-		ProgressBar1.Visible = True
 		
 		Exit Sub 'Nur für die ErrBehandlung notwenig
 error1: 
@@ -236,7 +230,7 @@ error1:
 		Else
 			' The timer is stopped before the sync starts so that a later tick cannot start a
 			' second run.
-			tmrStart.Enabled = CBool(False)
+			tmrStart.Enabled = False
 			' A Cancel clicked during the start delay closes the form before the sync starts.
 			If mbCancel = True Then
 				Me.Close()
@@ -245,7 +239,7 @@ error1:
 			' Both the form and the sync object start the run with a cleared cancel flag.
 			mbCancel = False
 			If Not objSync Is Nothing Then
-				objSync.Cancel = CBool(False)
+				objSync.Cancel = False
 				' This returns at once. Progress, errors and closing are handled in
 				' objSync_MakeVisual.
 				Call objSync.SynchonizeAsynchron()
