@@ -24,7 +24,7 @@ Namespace Global.CalSync
 		Public Property Direction As CalSyncProperties.Properties.csyncDirection
 		Public Property MasterType As CalBase.Calendar.calendarType
 		Public Property SlaveType As CalBase.Calendar.calendarType
-		Public Property ToDO As Integer
+		Public Property ToDo As Integer
 		Public Property RangeFrom As Date
 		Public Property RangeTo As Date
 		Public Property CancelAllowed As Boolean
@@ -54,7 +54,7 @@ Namespace Global.CalSync
 			Direction = objProp.Direction
 			MasterType = objProp.MasterType
 			SlaveType = objProp.SlaveType
-			ToDO = objProp.ToDo
+			ToDo = objProp.ToDo
 			RangeFrom = objProp.RangeFrom
 			RangeTo = objProp.RangeTo
 			CancelAllowed = objProp.CancelAllowed
@@ -121,7 +121,7 @@ Namespace Global.CalSync
 						colS.Remove(strFields(1))
 						If objM Is Nothing And objS Is Nothing Then
 							' Gone on both sides, unless both lie outside what was read.
-							If ToDO = 4 AndAlso Outside(Date.ParseExact(Split(strFields(2), vbTab)(0), CalBase.utils.DATE_FORMAT, Globalization.CultureInfo.InvariantCulture)) Then colHistory.Add(strLine)
+							If ToDo = 4 AndAlso Outside(Date.ParseExact(Split(strFields(2), vbTab)(0), CalBase.utils.DATE_FORMAT, Globalization.CultureInfo.InvariantCulture)) Then colHistory.Add(strLine)
 						ElseIf objS Is Nothing Then
 							Plan(colToMaster, objM, objM.Key, CalBase.CItem.CItemActionsStatus.syncaDelete_to_master, Nothing, strLine)
 						ElseIf objM Is Nothing Then
@@ -184,7 +184,7 @@ Namespace Global.CalSync
 
 		Private Function ReadAppts(ByVal objConnector As CalConnector.ICalendarConnector, ByVal nType As CalBase.Calendar.calendarType, ByRef colItems As CalBase.CItems) As Boolean
 			Dim nRange As CalConnector.ICalEnums.connectorRange = CalConnector.ICalEnums.connectorRange.connRangeAll
-			If ToDO = 4 Then nRange = CalConnector.ICalEnums.connectorRange.connRangeDates
+			If ToDo = 4 Then nRange = CalConnector.ICalEnums.connectorRange.connRangeDates
 			If objConnector.GetAppts(colItems, nRange, RangeFrom, RangeTo) = CalConnector.ICalEnums.connectorStatus.connStatOK Then Return True
 			AddError(CalBase.sapText(1010 + nType) & ": " & CalBase.sapText(CalSyncConstants.sapErrorCodes.SAP_SLAVE_CAL_OPEN_FAILED))
 			Return False

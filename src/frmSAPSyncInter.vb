@@ -96,14 +96,14 @@ Friend Class frmSAPSyncInter
 	Public Sub LoadProperties()
 	Call Me.objSync.LoadProperties("", False)
 		Select Case objSync.Direction
-			Case 1
+			Case CalSyncProperties.Properties.csyncDirection.csyncMasterToSlave
 				Info.Text = CalBase.ErrorHandler.sapText(mintFormTextOffset + 1, CalBase.ErrorHandler.sapText(1010 + objSync.MasterType), CalBase.ErrorHandler.sapText(1010 + objSync.SlaveType)) & vbCrLf
-			Case 2
+			Case CalSyncProperties.Properties.csyncDirection.csyncSlaveToMaster
 				Info.Text = CalBase.ErrorHandler.sapText(mintFormTextOffset + 1, CalBase.ErrorHandler.sapText(1010 + objSync.SlaveType), CalBase.ErrorHandler.sapText(1010 + objSync.MasterType)) & vbCrLf
 			Case Else
 				Info.Text = CalBase.ErrorHandler.sapText(mintFormTextOffset + 2, CalBase.ErrorHandler.sapText(1010 + objSync.MasterType), CalBase.ErrorHandler.sapText(1010 + objSync.SlaveType)) & vbCrLf
 		End Select
-		Select Case objSync.ToDO
+		Select Case objSync.ToDo
 			Case 1
 				Info.Text = Info.Text & CalBase.ErrorHandler.sapText(mintFormTextOffset + 3)
 			Case 4
