@@ -233,8 +233,6 @@ Friend Class frmGetEntCal
 		Dim strClassName As String
 		Dim objItem As CalBase.CItem
 		
-		colItems = New CalBase.CItems
-		
 		oSapCalendar = Nothing
 		loadR3data = False
 		Info.Text = sapText(HelpContextID + TXT_R3_OPEN)

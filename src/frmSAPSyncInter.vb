@@ -139,7 +139,7 @@ Friend Class frmSAPSyncInter
 			Case "syncreadm"
 				'nothing
 			Case "syncreads"
-				' Each step raises the bar only if it is still below that step's value, so
+				' Each step raises the bar only if it has not passed the step before, so
 				' repeated events never move the bar backwards.
 				If ProgressBar1.Value <= 40 Then
 					ProgressBar1.Value = 50
